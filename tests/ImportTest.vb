@@ -18,8 +18,13 @@ Public Class ImportTest
         Directory.CreateDirectory(Path.GetDirectoryName(ArcMain))
         Directory.CreateDirectory(Path.GetDirectoryName(Anagrafica))
         File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Ec-Menu.ini"), "[PERCORSI]" & vbLf & "ARCHIVI=" & Folder & vbLf)
-        Exec(ArcMain, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ArcMain.sql")))
+        Exec(ArcMain, Beside("ArcMain.sql"))
     End Sub
+
+    ' The text of a file copied beside the tests.
+    Private Shared Function Beside(ByVal aName As String) As String
+        Return File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, aName))
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(Folder, True)
@@ -72,7 +77,7 @@ Public Class ImportTest
     <Fact>
     Public Sub ImportsCompaniesStaffAndLonePersonsAfterTheLastKey()
         Exec(ArcMain, "INSERT INTO Main (IDDitta, ragioneSociale) VALUES (40, 'Ditta esistente')")
-        Exec(Anagrafica, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Anagrafica.sql")))
+        Exec(Anagrafica, Beside("Anagrafica.sql"))
 
         Assert.Equal({Summary(4, 4)}, Import())
 
@@ -86,19 +91,23 @@ Public Class ImportTest
     End Sub
 
     <Fact>
-    Public Sub NumbersFromOneCapsStaffAt99AndMakesNoNewCompanyWithoutLonePersons()
-        Exec(Anagrafica, File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Anagrafica.sql")) & "DELETE FROM tabAnagrafica WHERE IDPersona = 4;")
+    Public Sub NumbersFromOneCapsStaffAt99AndReportsAFailedInsert()
+        ' Main is empty; an operator key that is already taken makes the first insert fail.
+        Exec(ArcMain, "INSERT INTO Main1 (IDOperatore, cognome) VALUES (101, 'Orfano')")
+        Exec(Anagrafica, Beside("Anagrafica.sql") & "DELETE FROM tabAnagrafica WHERE IDPersona = 4;")
         For i As Integer = 101 To 200
             Exec(Anagrafica, "INSERT INTO tabAnagrafica (IDPersona, cognome) VALUES (?, ?); INSERT INTO tabPersonaleDitte VALUES (3, ?, 1)", i, "Persona" & i, i)
         Next
 
         Dim aShown As List(Of String) = Import()
 
-        Assert.Equal(2, aShown.Count)
-        Assert.StartsWith("Superato num. max (99) operatori per ditta - Persona", aShown(0))
-        Assert.Equal(Summary(3, 102), aShown(1))
+        Assert.Equal(3, aShown.Count)
+        Assert.StartsWith("Errore inserimento operatore - ", aShown(0))
+        Assert.StartsWith("Superato num. max (99) operatori per ditta - Persona", aShown(1))
+        Assert.Equal(Summary(3, 102), aShown(2))
+        ' No "Ditta NUOVA": every person has a company.
         Assert.Equal({"1", "2", "3"}, Rows("SELECT IDDitta FROM Main ORDER BY IDDitta").ConvertAll(Function(r) r(0)))
-        Assert.Equal({"102", "101", "399"}, Rows("SELECT COUNT(*), MIN(IDOperatore), MAX(IDOperatore) FROM Main1")(0))
+        Assert.Equal({"102", "101", "399", "Orfano"}, Rows("SELECT COUNT(*), MIN(IDOperatore), MAX(IDOperatore), (SELECT cognome FROM Main1 WHERE IDOperatore = 101) FROM Main1")(0))
     End Sub
 
     <Fact>
