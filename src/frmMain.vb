@@ -65,12 +65,12 @@ Public Class frmMain
 
         Else
 
-            ' The INNER JOIN keeps only companies that have staff rows, and ORDER BY IDDitta keeps
-            ' each company's rows together. The company-change check below depends on that order,
-            ' so a company split across the result would be inserted twice. Columns whose names
-            ' occur in several joined tables are read with the table prefix, as in
-            ' "tabDitte.nome".
-            aSQL = "SELECT * FROM ((((((tabPersonaleDitte INNER JOIN tabDitte ON tabPersonaleDitte.IDDitta = tabDitte.IDDitta) LEFT JOIN tabAnagrafica ON tabPersonaleDitte.IDPersona = tabAnagrafica.IDPersona) LEFT JOIN tabQualifica ON tabPersonaleDitte.IDQualifica = tabQualifica.IDQualifica) LEFT JOIN tabSettore ON tabDitte.settore = tabSettore.IDSettore) LEFT JOIN tabTitolo ON tabAnagrafica.titolo = tabTitolo.IDTitolo) LEFT JOIN tabAlbo ON tabAnagrafica.albo = tabAlbo.IDAlbo) ORDER BY tabDitte.IDDitta"
+            ' The INNER JOIN keeps only companies that have staff rows, and ORDER BY IDDitta, IDPersona
+            ' keeps each company's rows together, and within them each person's. The company- and
+            ' person-change checks below depend on that order, so a company or a person split across
+            ' the result would be inserted twice. Columns whose names occur in several joined tables
+            ' are read with the table prefix, as in "tabDitte.nome".
+            aSQL = "SELECT * FROM ((((((tabPersonaleDitte INNER JOIN tabDitte ON tabPersonaleDitte.IDDitta = tabDitte.IDDitta) LEFT JOIN tabAnagrafica ON tabPersonaleDitte.IDPersona = tabAnagrafica.IDPersona) LEFT JOIN tabQualifica ON tabPersonaleDitte.IDQualifica = tabQualifica.IDQualifica) LEFT JOIN tabSettore ON tabDitte.settore = tabSettore.IDSettore) LEFT JOIN tabTitolo ON tabAnagrafica.titolo = tabTitolo.IDTitolo) LEFT JOIN tabAlbo ON tabAnagrafica.albo = tabAlbo.IDAlbo) ORDER BY tabDitte.IDDitta, tabPersonaleDitte.IDPersona"
             Try
                 Dim aErrSQL As String = ""
                 Dim aResult As EcDataObj.eDataErr = EcDataObj.EcForwardOnly(aRecordSet, aSQL, aConnDB, aErrSQL)

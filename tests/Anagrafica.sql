@@ -1,6 +1,6 @@
 -- The old archive Anagrafica.mdb, with the tables and columns that the import reads, and a few rows:
--- companies 1 and 2 have staff (a staff row of 2 names a person who is missing), person 4 has no
--- company, company 3 has no staff.
+-- companies 1 and 2 have staff (a staff row of 2 names a person who is missing, person 1 has two
+-- staff rows of 1, not next to each other), person 4 has no company, company 3 has no staff.
 CREATE TABLE tabDitte (IDDitta INTEGER PRIMARY KEY, nome TEXT, via TEXT, numero TEXT, cap TEXT, comune TEXT, provincia TEXT, telefono TEXT, fax TEXT, email TEXT, sitoWeb TEXT, partitaIVA TEXT, settore INTEGER, localitàAlboArtigiani TEXT, numeroAlboArtigiani TEXT, localitàCCIAA TEXT, numeroCCIAA TEXT);
 CREATE TABLE tabAnagrafica (IDPersona INTEGER PRIMARY KEY, cognome TEXT, nome TEXT, titolo INTEGER, albo INTEGER, città TEXT, nIscrizione TEXT, via TEXT, numero TEXT, cap TEXT, comune TEXT, provincia TEXT, telefono TEXT, cellulare TEXT, fax TEXT, email TEXT, nIscrizioneMinInt TEXT);
 CREATE TABLE tabPersonaleDitte (IDDitta INTEGER, IDPersona INTEGER, IDQualifica INTEGER);
@@ -22,4 +22,4 @@ INSERT INTO tabAnagrafica VALUES
     (2, 'Neri', 'Anna', 2, 2, 'Bergamo', '567', 'Via Mazzini', '6', '24100', 'Bergamo', 'BG', NULL, NULL, NULL, NULL, NULL),
     (3, 'Gialli', 'Luca', NULL, NULL, NULL, NULL, 'Via Po', '2', '25100', 'Brescia', 'BS', '030 444', NULL, NULL, NULL, NULL),
     (4, 'Blu', 'Carla', 1, 2, 'Milano', '89', 'Via Manzoni', '7', '20100', 'Milano', 'MI', NULL, '333 4', NULL, NULL, 'MI-4');
-INSERT INTO tabPersonaleDitte VALUES (1, 1, 1), (1, 2, 2), (2, 9, 2), (2, 3, 1);
+INSERT INTO tabPersonaleDitte VALUES (1, 1, 1), (1, 2, 2), (2, 9, 2), (2, 3, 1), (1, 1, 2);
