@@ -189,9 +189,13 @@ Public Class frmMain
                     Case EcDataObj.eDataErr.NoDato
                 End Select
             Catch ex As System.Exception
-                ' The reader is closed before the error propagates. The later passes, the summary
-                ' and the closing of the form are then skipped.
+                ' The reader and the connection are closed, and the cursor and the button restored,
+                ' before the error propagates. The later passes, the summary and the closing of the
+                ' form are then skipped.
                 EcDataObj.EcObjClose(aRecordSet)
+                EcDataObj.EcObjClose(aConnDB)
+                Me.Cursor = Cursors.Default
+                cmdOK.Enabled = True
                 Throw ex
             End Try
             EcDataObj.EcObjClose(aRecordSet)
@@ -286,6 +290,9 @@ Public Class frmMain
                 End Select
             Catch ex As System.Exception
                 EcDataObj.EcObjClose(aRecordSet)
+                EcDataObj.EcObjClose(aConnDB)
+                Me.Cursor = Cursors.Default
+                cmdOK.Enabled = True
                 Throw ex
             End Try
             EcDataObj.EcObjClose(aRecordSet)
@@ -347,6 +354,9 @@ Public Class frmMain
                 End Select
             Catch ex As System.Exception
                 EcDataObj.EcObjClose(aRecordSet)
+                EcDataObj.EcObjClose(aConnDB)
+                Me.Cursor = Cursors.Default
+                cmdOK.Enabled = True
                 Throw ex
             End Try
             EcDataObj.EcObjClose(aRecordSet)
