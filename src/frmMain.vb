@@ -42,7 +42,7 @@ Public Class frmMain
 
         ' The first record under this order on field 0 is read as the highest company key already
         ' in the archive, and new companies are numbered after it.
-        modArchivi.FiltraDati(EcDitte.eArcDB.ArcMain, EcDitte.eArcTable.Main, EcDitte.eArcType.Dato, "", "@" & 0 & "@ DESC")
+        modArchivi.FiltraDati(EcDitte.eArcDB.ArcMain, EcDitte.eArcTable.Main, EcDitte.eArcType.Dato, "", "@0@ DESC")
         If modArchivi.CurrentRecord Is Nothing Then
             ' With an empty archive, numbering starts from 0, so the first imported company gets
             ' key 1.
@@ -257,9 +257,8 @@ Public Class frmMain
                                 aRecord.Add(0, TmpUltKeyRif * 100 + TmpCount)
                                 aRecord.Add(1, TmpUltKeyRif)
                                 aRecord.Add(2, EcBase.NullDef(aRecordSet("cognome"), ""))
-                                ' Unqualified names work here because tabPersonaleDitte, the only
-                                ' other table carrying person data, is NULL in every row kept by
-                                ' the WHERE.
+                                ' Unqualified names work here because tabDitte, the other table
+                                ' with these columns, is not in this join.
                                 aRecord.Add(3, EcBase.NullDef(aRecordSet("nome"), ""))
                                 aRecord.Add(4, EcBase.NullDef(aRecordSet("tabTitolo.titolo"), ""))
                                 aRecord.Add(5, EcBase.NullDef(aRecordSet("tabAlbo.albo"), ""))
