@@ -1,6 +1,5 @@
 ' Stand-in for Valvano, the maker's general library, which is not to be had here: only what
 ' EcAnagCnv calls.
-Imports System.Windows.Forms
 
 Namespace Valvano
 
